@@ -110,7 +110,7 @@ Public Class MainForm
         oBuilder.Password = txtPassword.Text
         oBuilder.PersistSecurityInfo = True
         oBuilder.UserID = txtUsername.Text
-        oBuilder.InitialCatalog = ddlDatabase.SelectedValue & ""
+        oBuilder.InitialCatalog = ddlDatabase.SelectedItem & ""
         oBuilder.DataSource = txtIstanza.Text
         Dim oConnection As New System.Data.SqlClient.SqlConnection(oBuilder.ConnectionString)
         oConnection.Open()
@@ -143,11 +143,17 @@ Public Class MainForm
         oExportData.moFileGroups = aParameters(eParameters.FileGroups)
 
         ' Save runs on its own thread while this loop polls mbDone every 500 ms and reports mnDone
-        ' as the percentage. The loop returns only after Save sets mbDone.
+        ' as the percentage. The loop returns after Save sets mbDone, or stops the thread when
+        ' Cancel was pressed.
         Dim oThread As New System.Threading.Thread(AddressOf oExportData.Save)
         oThread.Start()
 
         While Not oExportData.mbDone
+            If moBackgroundWorker.CancellationPending Then
+                oThread.Abort()
+                e.Cancel = True
+                Exit Sub
+            End If
             moBackgroundWorker.ReportProgress(oExportData.mnDone)
             System.Threading.Thread.Sleep(500)
         End While
@@ -202,6 +208,7 @@ Public Class MainForm
 
             oServer.Databases.Refresh()
 
+            ddlDatabase.Items.Clear()
             For Each oDatabase As Microsoft.SqlServer.Management.Smo.Database In oServer.Databases
                 ddlDatabase.Items.Add(oDatabase.Name)
             Next
