@@ -63,6 +63,7 @@ Public Module StandIn
         oExport.mbSaveStruct = True
         oExport.mbSaveData = True
         oExport.mbIndexes = bIndexes
+        oExport.mbNoLock = True
         oExport.moTableExport = oTables
         oExport.moFileGroups = oFileGroups
         oExport.Save()
