@@ -10,15 +10,23 @@ Public Class ExportImportTests
         NewDatabase("shop")
         Dim sScript As String = File.ReadAllText(ExportScript("shop", True, New ArrayList(BOTH), New Hashtable From {{"Parent", "FG1"}}))
         Assert.InRange(sScript.IndexOf("CREATE TABLE IF NOT EXISTS [dbo].[Parent] ("), 0, sScript.IndexOf("CREATE TABLE IF NOT EXISTS [dbo].[Child] ("))
-        Assert.Contains("INSERT INTO [dbo].[Parent] ([Id], [Name], [Born], [Active], [Score]) VALUES (1, 'O''Brien' + CHAR(13) + '' + CHAR(10) + 'line2', convert(datetime, '2024-1-5 10:3:7', 102), 1, 1.5)" & vbLf, sScript)
+        Assert.Contains("INSERT INTO [dbo].[Parent] ([Id], [Name], [Born], [Active], [Score]) VALUES (1, N'O''Brien' + CHAR(13) + N'' + CHAR(10) + N'line2', convert(datetime, '2024-1-5 10:3:7', 102), 1, 1.5)" & vbLf, sScript)
         Assert.Contains("INSERT INTO [dbo].[Parent] ([Id], [Name], [Born], [Active], [Score]) VALUES (2, NULL, NULL, 0, NULL)" & vbLf, sScript)
-        Assert.Contains("INSERT INTO [dbo].[Child] ([Id], [ParentId], [Note]) VALUES (1, 1, 'first')" & vbLf, sScript)
+        Assert.Contains("INSERT INTO [dbo].[Child] ([Id], [ParentId], [Note]) VALUES (1, 1, N'first')" & vbLf, sScript)
+        Assert.Contains("SET IDENTITY_INSERT [dbo].[Parent] ON" & vbLf, sScript)
         Assert.Contains("[Score] FLOAT) ON [FG1];", sScript)
         Assert.Contains("CREATE INDEX IF NOT EXISTS [dbo].[IX_Parent_Name] ON [Parent] ([Name]) ON [FG1];", sScript)
 
         Dim sPlain As String = File.ReadAllText(ExportScript("shop", False, New ArrayList(BOTH), New Hashtable))
         Assert.DoesNotContain("CREATE INDEX", sPlain)
         Assert.DoesNotContain("ON [FG1]", sPlain)
+
+        ' Tables that reference each other can't be ordered, and are still written.
+        Execute("cycle", "CREATE TABLE [dbo].[A] ([Id] INTEGER PRIMARY KEY, [BId] INTEGER REFERENCES [B] ([Id])); CREATE TABLE [dbo].[B] ([Id] INTEGER PRIMARY KEY, [AId] INTEGER REFERENCES [A] ([Id]));" &
+                "INSERT INTO [dbo].[A] VALUES (1, NULL); INSERT INTO [dbo].[B] VALUES (1, 1);")
+        Dim sCycle As String = File.ReadAllText(ExportScript("cycle", False, New ArrayList({"A", "B"}), New Hashtable))
+        Assert.Contains("INSERT INTO [dbo].[A] ([Id], [BId]) VALUES (1, NULL)", sCycle)
+        Assert.Contains("INSERT INTO [dbo].[B] ([Id], [AId]) VALUES (1, 1)", sCycle)
     End Sub
 
     <Fact>

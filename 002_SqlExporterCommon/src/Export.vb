@@ -72,7 +72,7 @@ Public Class Export
             moDatabase = New Database(moServer, sDatabase)
             moDatabase.Tables.Refresh()
             ' A second, plain ADO.NET connection on the same server and database.
-            ' Table.SaveData reads the rows through it.
+            ' Table.SaveData reads the rows through it, and Save closes it.
             poDb = New SqlConnection(moServerConnection.ConnectionString & ";Initial Catalog=" & sDatabase)
             poDb.Open()
         Catch exc As Exception
@@ -179,6 +179,15 @@ Public Class Export
                     Next
                     nCycle += 1
                 End While
+                ' Tables in a cycle are never placed above. They follow the others, so that
+                ' they are still written.
+                For Each oTable As Microsoft.SqlServer.Management.Smo.Table In moDatabase.Tables
+                    If Not oTable.IsSystemObject And oTable.Name <> "dtproperties" And Not oMustDo.Contains(oTable.Name) Then
+                        oMustDo.Add(oTable.Name, oTable)
+                        sTables(i) = oTable.Name
+                        i += 1
+                    End If
+                Next
                 mnDone = 0
                 msWhat = "Structure and data, writing"
                 For i = 0 To sTables.Length - 1
@@ -206,8 +215,10 @@ Public Class Export
         Catch exc As Exception
             meException = exc
         Finally
-            ' Runs even after an exception, so the file is closed and mbDone is always set.
+            ' Runs even after an exception, so the file and the connection are closed and
+            ' mbDone is always set.
             If oStreamWriter IsNot Nothing Then oStreamWriter.Close()
+            If poDb IsNot Nothing Then poDb.Close()
             mbDone = True
 
         End Try

@@ -20,7 +20,7 @@ Public Module Functions
     End Sub
 
     ''' <summary>
-    ''' The table name is written exactly as given, without brackets.
+    ''' The table name is written exactly as given, so the caller brackets it.
     ''' </summary>
     Public Sub WriteIdentityOff(ByVal sTableName As String, ByVal oStreamWriter As StreamWriter)
         oStreamWriter.WriteLine("SET IDENTITY_INSERT " + sTableName + " OFF")

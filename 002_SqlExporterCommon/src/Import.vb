@@ -14,30 +14,31 @@ Public Class Import
     ''' after the last GO are never executed.
     ''' </summary>
     Public Sub DoWork(Optional ByVal oLog As StreamWriter = Nothing)
-        Dim oSR As New System.IO.StreamReader(psFile)
-        Dim s As String = ""
-        While Not oSR.EndOfStream
-            Dim s1 As String = oSR.ReadLine()
-            If s1 = "GO" Then
-                Try
-                    If poDb.State = ConnectionState.Closed Then poDb.Open()
-                    Dim oCmd As New SqlCommand(s, poDb)
-                    oCmd.ExecuteNonQuery()
-                Catch exc As Exception
-                    If oLog IsNot Nothing Then
-                        oLog.WriteLine(exc.Message)
-                    Else
-                        Throw New ImportException(exc.Message)
-                    End If
-                Finally
-                    ' Cleared even after a failure, so a failed batch is never retried or
-                    ' merged into the next.
-                    s = ""
-                End Try
-            Else
-                s &= s1 & Environment.NewLine
-            End If
-        End While
-        oSR.Close()
+        ' Using closes the file even when a failed batch raises ImportException.
+        Using oSR As New System.IO.StreamReader(psFile)
+            Dim s As String = ""
+            While Not oSR.EndOfStream
+                Dim s1 As String = oSR.ReadLine()
+                If s1 = "GO" Then
+                    Try
+                        If poDb.State = ConnectionState.Closed Then poDb.Open()
+                        Dim oCmd As New SqlCommand(s, poDb)
+                        oCmd.ExecuteNonQuery()
+                    Catch exc As Exception
+                        If oLog IsNot Nothing Then
+                            oLog.WriteLine(exc.Message)
+                        Else
+                            Throw New ImportException(exc.Message)
+                        End If
+                    Finally
+                        ' Cleared even after a failure, so a failed batch is never retried or
+                        ' merged into the next.
+                        s = ""
+                    End Try
+                Else
+                    s &= s1 & Environment.NewLine
+                End If
+            End While
+        End Using
     End Sub
 End Class

@@ -34,7 +34,7 @@ Public Class Table
             If oColumn.Identity Then bIsIdentity = True
         Next
         If bIsIdentity Then
-            WriteIdentityOn(poTable.Name, oStreamWriter)
+            WriteIdentityOn("[" & poTable.Schema.Replace("]", "]]") & "].[" & poTable.Name.Replace("]", "]]") & "]", oStreamWriter)
         End If
         ' Closing brackets are doubled so that a name keeps its quoting. For example, a]b
         ' becomes [a]]b].
@@ -63,11 +63,12 @@ Public Class Table
                 If Convert.IsDBNull(o) Then
                     sValues &= "NULL"
                 ElseIf o.GetType Is GetType(SqlTypes.SqlString) Or o.GetType Is GetType(String) Then
+                    ' Unicode literals, so that no character is lost to the server's code page.
                     ' Quotes are doubled, and CR and LF become CHAR() concatenations. Without
                     ' this, a line break inside a value would reach the script, and a value
                     ' line reading GO would split the batch on replay. For example, it's
-                    ' becomes 'it''s'.
-                    sValues &= "'" & o.ToString.Replace("'", "''").Replace(vbCr, "' + CHAR(13) + '").Replace(vbLf, "' + CHAR(10) + '") & "'"
+                    ' becomes N'it''s'.
+                    sValues &= "N'" & o.ToString.Replace("'", "''").Replace(vbCr, "' + CHAR(13) + N'").Replace(vbLf, "' + CHAR(10) + N'") & "'"
                 ElseIf o.GetType Is GetType(SqlTypes.SqlInt16) Or o.GetType Is GetType(SqlTypes.SqlInt32) Or o.GetType Is GetType(SqlTypes.SqlInt64) Or o.GetType Is GetType(Int64) Or o.GetType Is GetType(Int32) Or o.GetType Is GetType(Int16) Then
                     sValues &= o.ToString.Replace(",", ".")
                 ElseIf o.GetType Is GetType(SqlTypes.SqlBoolean) Or o.GetType Is GetType(Boolean) Then
@@ -84,8 +85,9 @@ Public Class Table
                     sValues &= s
                 ElseIf o.GetType Is GetType(Decimal) Or o.GetType Is GetType(Double) Then
                     ' A comma produced by the current culture becomes a point. For example,
-                    ' "1,5" becomes 1.5.
-                    sValues &= o.ToString.Replace(",", ".")
+                    ' "1,5" becomes 1.5. A Double is written in full ("R"), so that it reads
+                    ' back the same.
+                    sValues &= If(TypeOf o Is Double, CDbl(o).ToString("R"), o.ToString).Replace(",", ".")
                 Else
                     ' Any other column type, such as binary, stops the whole export.
                     ' Export.Save stores the error in meException.
@@ -108,7 +110,7 @@ Public Class Table
         ' the script is replayed on one connection. The OFF line runs within whatever batch
         ' follows.
         If bIsIdentity Then
-            WriteIdentityOff(poTable.Name, oStreamWriter)
+            WriteIdentityOff("[" & poTable.Schema.Replace("]", "]]") & "].[" & poTable.Name.Replace("]", "]]") & "]", oStreamWriter)
         End If
     End Sub
 End Class
