@@ -35,6 +35,7 @@ Public Class MainFormTests
         GetType(MainForm).Assembly.EntryPoint.Invoke(Nothing, New Object() {New String() {}})
 
         SqlExporter.WinForm.My.MySettings.Default.Reload()
+        Assert.DoesNotContain(PASSWORD, CStr(SqlExporter.WinForm.My.MySettings.Default.Item("SETT_PASSWORD")))
         Using oForm As New MainForm
             oForm.Show()
             Assert.Equal({Instance, LOGIN, PASSWORD}, {oForm.txtIstanza.Text, oForm.txtUsername.Text, oForm.txtPassword.Text})
@@ -69,6 +70,43 @@ Public Class MainFormTests
             Dim sScript As String = File.ReadAllText(ExportScript("chosen", False, oTables.moTableExport, oTables.moTableFileGroup))
             Assert.DoesNotContain("[dbo].[Child]", sScript)
             Assert.Contains("[Score] FLOAT) ON [FG2];", sScript)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Picks the database, clicks Export (and Cancel if asked), and waits for the end message,
+    ''' which a timer closes. Returns the script, or "" when none was written.
+    ''' </summary>
+    Private Shared Function ExportThroughTheWindow(ByVal oForm As MainForm, ByVal sDatabase As String, ByVal bCancel As Boolean) As String
+        oForm.ddlDatabase.Items.Add(sDatabase)
+        oForm.ddlDatabase.SelectedItem = sDatabase
+        oForm.txtSavePath.Text = Path.Combine(Folder, sDatabase & Guid.NewGuid().ToString("N") & ".sql")
+        oForm.chkStruttura.Checked = True
+        oForm.chkDati.Checked = True
+        Using oTimer As New Timer With {.Interval = 100}
+            AddHandler oTimer.Tick, Sub()
+                                        For Each oMessage As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot oForm).ToList()
+                                            oMessage.Close()
+                                        Next
+                                    End Sub
+            oTimer.Start()
+            oForm.btnEsporta.PerformClick()
+            If bCancel Then oForm.btnCancel.PerformClick()
+            While Not oForm.btnEsporta.Enabled
+                Application.DoEvents()
+            End While
+        End Using
+        Return If(File.Exists(oForm.txtSavePath.Text), File.ReadAllText(oForm.txtSavePath.Text), "")
+    End Function
+
+    <Fact>
+    Public Sub ExportWritesTheChosenDatabase_AfterAnother_AndCancelStopsIt()
+        NewDatabase("first")
+        Execute("second", "CREATE TABLE [dbo].[Other] ([Id] INTEGER PRIMARY KEY); WITH RECURSIVE n(x) AS (SELECT 1 UNION ALL SELECT x + 1 FROM n WHERE x < 100000) INSERT INTO [dbo].[Other] SELECT x FROM n;")
+        Using oForm As MainForm = Connected()
+            Assert.Contains("INSERT INTO [dbo].[Parent]", ExportThroughTheWindow(oForm, "first", False))
+            Assert.Contains("VALUES (100000)", ExportThroughTheWindow(oForm, "second", False))
+            Assert.DoesNotContain("VALUES (100000)", ExportThroughTheWindow(oForm, "second", True))
         End Using
     End Sub
 

@@ -34,9 +34,9 @@ Public Class MainForm
 
         Dim aParameters As New Hashtable
 
-        ' The table selection is built here only if btnTables_Click has not already built one.
-        ' Once set, oFrmTables is kept and reused by every later export.
-        If oFrmTables Is Nothing Then
+        ' The table selection is built here only if btnTables_Click has not already built one
+        ' for the chosen database. It is kept and reused by later exports of that database.
+        If oFrmTables Is Nothing OrElse oFrmTables.msDatabase <> ddlDatabase.SelectedItem Then
             Try
                 Dim oServerConnection As New Microsoft.SqlServer.Management.Common.ServerConnection(txtIstanza.Text, txtUsername.Text, txtPassword.Text)
                 Dim oServer As New Microsoft.SqlServer.Management.Smo.Server(oServerConnection)
@@ -118,8 +118,12 @@ Public Class MainForm
         Dim oImportData As New SqlExporter.Common.Import(txtImport.Text, oConnection)
 
         Dim writer As New System.IO.StreamWriter("c:\log.txt")
-        oImportData.DoWork(writer)
-        writer.Close()
+        Try
+            oImportData.DoWork(writer)
+        Finally
+            writer.Close()
+            oConnection.Close()
+        End Try
 
     End Sub
 
@@ -144,9 +148,10 @@ Public Class MainForm
 
         ' Save runs on its own thread while this loop polls mbDone every 500 ms and reports mnDone
         ' as the percentage. The loop returns after Save sets mbDone, or stops the thread when
-        ' Cancel was pressed.
+        ' Cancel was pressed. Save is not started when the connection failed, so the file is
+        ' left as it was and meException keeps that error.
         Dim oThread As New System.Threading.Thread(AddressOf oExportData.Save)
-        oThread.Start()
+        If oExportData.meException Is Nothing Then oThread.Start()
 
         While Not oExportData.mbDone
             If moBackgroundWorker.CancellationPending Then
@@ -191,13 +196,18 @@ Public Class MainForm
         ' restored on the next start.
         My.Settings.Item("SETT_INSTANCE") = txtIstanza.Text
         My.Settings.Item("SETT_USERNAME") = txtUsername.Text
-        My.Settings.Item("SETT_PASSWORD") = txtPassword.Text
+        ' The password is saved encrypted for the current user, never in plain text.
+        My.Settings.Item("SETT_PASSWORD") = Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(txtPassword.Text), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
     End Sub
 
     Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         txtIstanza.Text = My.Settings.Item("SETT_INSTANCE")
         txtUsername.Text = My.Settings.Item("SETT_USERNAME")
-        txtPassword.Text = My.Settings.Item("SETT_PASSWORD")
+        Try
+            txtPassword.Text = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(My.Settings.Item("SETT_PASSWORD")), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch
+            ' Nothing saved yet, or a value that this user cannot decrypt: the password is typed again.
+        End Try
     End Sub
 
     Private Sub ddlDatabase_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddlDatabase.DropDown
@@ -228,7 +238,7 @@ Public Class MainForm
             oDatabase.Tables.Refresh()
 
             ' Replaces any earlier selection with one for the database now chosen.
-            ' btnEsporta_Click then reuses it instead of building its own.
+            ' btnEsporta_Click then reuses it for that database instead of building its own.
             oFrmTables = New Tables(oDatabase)
             oFrmTables.ShowDialog()
 

@@ -6,9 +6,11 @@ Public Class Tables
 
     Public moTableExport As New ArrayList
     Public moTableFileGroup As New Hashtable
+    Public msDatabase As String
 
     Public Sub New(ByVal oDatabase As Microsoft.SqlServer.Management.Smo.Database)
         InitializeComponent()
+        msDatabase = oDatabase.Name
         ' The same tables that Export writes: no system objects and no dtproperties.
         For Each oTable As Microsoft.SqlServer.Management.Smo.Table In oDatabase.Tables
             If Not oTable.IsSystemObject And oTable.Name <> "dtproperties" Then
