@@ -7,10 +7,10 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Class Table
     Private poTable As Microsoft.SqlServer.Management.Smo.Table
-    Private poDatabase As SqlConnection
-    Public Sub New(ByVal oTable As Microsoft.SqlServer.Management.Smo.Table, ByVal oDatabase As SqlConnection)
+    Private poDb As SqlConnection
+    Public Sub New(ByVal oTable As Microsoft.SqlServer.Management.Smo.Table, ByVal oDb As SqlConnection)
         poTable = oTable
-        poDatabase = oDatabase
+        poDb = oDb
     End Sub
     Public Sub SaveStructure(ByVal oScriptOptions As ScriptingOptions, ByVal oStreamWriter As StreamWriter, ByVal sFileGroup As String)
         WriteBegin(poTable.Name, oStreamWriter)
@@ -51,7 +51,7 @@ Public Class Table
         If bNoLock Then
             sSelect &= " WITH (NOLOCK) "
         End If
-        Dim oCmd As New SqlCommand(sSelect, poDatabase)
+        Dim oCmd As New SqlCommand(sSelect, poDb)
         Dim oDr As SqlDataReader = oCmd.ExecuteReader()
         Dim i As Integer
         i = 0
