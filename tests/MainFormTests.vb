@@ -64,7 +64,7 @@ Public Class MainFormTests
             Assert.Equal({"Child", "Parent"}, oTables.moTableExport.Cast(Of String)().OrderBy(Function(s) s))
             oTables.Show()
             For Each oRow As DataGridViewRow In oTables.grdTables.Rows
-                If CStr(oRow.Cells(1).Value) = "Child" Then oRow.Cells(0).Value = False Else oRow.Cells(2).Value = "FG2"
+                If CStr(oRow.Cells(oTables.colTable.Index).Value) = "Child" Then oRow.Cells(oTables.colExport.Index).Value = False Else oRow.Cells(oTables.colFileGroup.Index).Value = "FG2"
             Next
             oTables.btnOK.PerformClick()
             Dim sScript As String = File.ReadAllText(ExportScript("chosen", False, oTables.moTableExport, oTables.moTableFileGroup))
